@@ -1,0 +1,1 @@
+CREATE TABLE [Student] ([学号] TEXT, [姓名] TEXT, [性别] TEXT, [电话号码] TEXT, [民族] TEXT, [宿舍号] TEXT, [身份证号码] TEXT, [年级] TEXT, [专业] TEXT, [班级] TEXT, [政治面貌] TEXT, [家庭住址] TEXT, [邮编] TEXT, [家长姓名] TEXT, [家长联系方式] TEXT, [备注] TEXT);
