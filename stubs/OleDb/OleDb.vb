@@ -34,7 +34,8 @@ Public Class OleDbDataAdapter
     Inherits DbDataAdapter
 End Class
 
-' Makes an adapter's insert, update and delete commands for Update, which DB_Connection never calls.
+' The provider's builder makes an adapter's commands for Update, which DB_Connection never calls,
+' so this one only keeps the adapter it is given.
 Public Class OleDbCommandBuilder
     Public ReadOnly DataAdapter As OleDbDataAdapter
 
