@@ -34,9 +34,13 @@ Public Class DB_Connection
         DBAdp = New OleDb.OleDbDataAdapter
         DBAdp.SelectCommand = DBCmd
         DBCmdBd = New OleDb.OleDbCommandBuilder(DBAdp)
-        DBAdp.Fill(DS)
-        DT.Clear()
-        DBAdp.Fill(DT)
+        Try
+            DBAdp.Fill(DS)
+            DT.Clear()
+            DBAdp.Fill(DT)
+        Finally
+            DBConnect.Close()
+        End Try
         Return DS
     End Function
 
@@ -66,8 +70,11 @@ Public Class DB_Connection
         DBCmd.Parameters.AddWithValue("@A14", Info(13))
         DBCmd.Parameters.AddWithValue("@A15", Info(14))
         DBCmd.Parameters.AddWithValue("@A16", Info(15))
-        DBCmd.ExecuteNonQuery()
-        DBConnect.Close()
+        Try
+            DBCmd.ExecuteNonQuery()
+        Finally
+            DBConnect.Close()
+        End Try
     End Sub
 
     Public Sub UpdateManyNewData(ByVal Info() As String, ByVal Grade As String, ByVal Major As String, ByVal InClass As String)
@@ -84,8 +91,11 @@ Public Class DB_Connection
         DBCmd.Parameters.AddWithValue("@A4", Grade)
         DBCmd.Parameters.AddWithValue("@A5", Major)
         DBCmd.Parameters.AddWithValue("@A6", InClass)
-        DBCmd.ExecuteNonQuery()
-        DBConnect.Close()
+        Try
+            DBCmd.ExecuteNonQuery()
+        Finally
+            DBConnect.Close()
+        End Try
     End Sub
     Public Sub UpdateData(ByVal StudentID As String, ByVal INFO() As String)
         Dim DBConnect As OleDb.OleDbConnection = New OleDb.OleDbConnection
@@ -112,8 +122,11 @@ Public Class DB_Connection
         DBCmd.Parameters.AddWithValue("@A13", INFO(12))
         DBCmd.Parameters.AddWithValue("@A14", INFO(13))
         DBCmd.Parameters.AddWithValue("@StudentID", StudentID)
-        DBCmd.ExecuteNonQuery()
-        DBConnect.Close()
+        Try
+            DBCmd.ExecuteNonQuery()
+        Finally
+            DBConnect.Close()
+        End Try
     End Sub
     Public Sub DeleteStudentInfo(ByVal StudentID As String)
         Dim DBConnect As OleDb.OleDbConnection = New OleDb.OleDbConnection
@@ -124,8 +137,11 @@ Public Class DB_Connection
         ' error is raised.
         DBCmd = New OleDb.OleDbCommand("DELETE FROM [Student] WHERE [学号]=@StudentID", DBConnect)
         DBCmd.Parameters.AddWithValue("@StudentID", StudentID)
-        DBCmd.ExecuteNonQuery()
-        DBConnect.Close()
+        Try
+            DBCmd.ExecuteNonQuery()
+        Finally
+            DBConnect.Close()
+        End Try
     End Sub
 
 End Class

@@ -3,11 +3,12 @@
 Public Class StudentJobTests
     Private ReadOnly Folder As String = Directory.CreateTempSubdirectory().FullName
     Private ReadOnly School As New DB_Connection.DB_Connection
+    Private ReadOnly DbFile As String
 
     Public Sub New()
-        Dim file = Path.Combine(Folder, "D_Base", "ActiveData_1.mdb")
-        Directory.CreateDirectory(Path.GetDirectoryName(file))
-        Using db As New SqliteConnection("Data Source=" & file)
+        DbFile = Path.Combine(Folder, "D_Base", "ActiveData_1.mdb")
+        Directory.CreateDirectory(Path.GetDirectoryName(DbFile))
+        Using db As New SqliteConnection("Data Source=" & DbFile)
             db.Open()
             Call New SqliteCommand(IO.File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "D_Base", "ActiveData_1.sql")), db).ExecuteNonQuery()
         End Using
@@ -25,6 +26,12 @@ Public Class StudentJobTests
         Return DT.Rows.Cast(Of DataRow)().ToArray()
     End Function
 
+    ' Counts this process's open handles on the database once closed connections leave the pool.
+    Private Function OpenHandles() As Integer
+        SqliteConnection.ClearAllPools()
+        Return Directory.GetFiles("/proc/self/fd").Count(Function(fd) New FileInfo(fd).LinkTarget = DbFile)
+    End Function
+
     ' Compares every column in order; an empty (NULL) cell reads as "".
     Private Sub AssertRow(expected As String(), row As DataRow)
         Assert.Equal(expected, row.ItemArray.Select(Function(cell) Convert.ToString(cell)).ToArray())
@@ -38,6 +45,7 @@ Public Class StudentJobTests
         Assert.Same(DS, School.ReturnAll(DS, DT))
         Assert.Equal(2, DS.Tables(0).Rows.Count)
         Assert.Equal({"1", "2"}, DT.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("学号"))))
+        Assert.Equal(0, OpenHandles())
     End Sub
 
     <Fact>
